@@ -8,7 +8,9 @@ namespace JalteVex
     using System.Management;
     using System.Net.NetworkInformation;
     using System.Runtime.CompilerServices;
+    using System.Security.Cryptography;
     using System.Security.Principal;
+    using System.Text;
 
     /// <summary>
     /// Builds and caches a machine fingerprint from a salt and the current mode settings. An
@@ -156,12 +158,30 @@ namespace JalteVex
 
         private string ComputeHardwareID(string salt)
         {
-            // The computing method is found by name at run time through late binding, so renaming
-            // the target method gives no compile error; it fails only when this call runs.
-            return (string)NewLateBinding.LateCall(this, null, StringResources.Lookup(-231712145), new object[]
+            return HashComponentValues(salt);
+        }
+
+        /// <summary>
+        /// Joins the component values that the current settings select and returns the SHA-256 of
+        /// that text followed by the salt, as hex.
+        /// </summary>
+        private string HashComponentValues(string salt)
+        {
+            string text = GetComponentValue1() + GetComponentValue2() + GetComponentValue3() + GetComponentValue4() + GetComponentValue5();
+            text += hddSerialAlgorithmVersion == 1 ? GetDriveValueByIndex() : GetDriveValueViaRelated();
+            text += GetMacAddresses();
+            if (EnableMoreDistinctMode)
             {
-                salt
-            }, null, null, null, true);
+                text += Conversions.ToString(GetComponentValue6()) + GetComponentValue7() + GetComponentValue8();
+            }
+            if (EnableTerminalServicesMode)
+            {
+                text += GetCurrentUserName();
+            }
+            using (SHA256 sha = SHA256.Create())
+            {
+                return BitConverter.ToString(sha.ComputeHash(Encoding.UTF8.GetBytes(text + salt))).Replace("-", string.Empty);
+            }
         }
 
         /// <summary>

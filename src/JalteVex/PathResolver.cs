@@ -1,0 +1,17 @@
+#pragma warning disable 1591
+
+namespace JalteVex
+{
+    using System;
+
+    internal static class PathResolver
+    {
+        /// <summary>
+        /// Expands the environment variables in a path, such as %APPDATA% or %HOME%.
+        /// </summary>
+        public static object aud(string path)
+        {
+            return Environment.ExpandEnvironmentVariables(path);
+        }
+    }
+}
