@@ -57,6 +57,32 @@ namespace JalteVex.Tests
         }
 
         [Fact]
+        public void NagScreenEnterLicenseOpensTheRegistrationForm()
+        {
+            using (RegistryChunk setup = new RegistryChunk())
+            {
+                TLLInterface licensing = new TLLInterface(setup.Chunk);
+                licensing.NagScreenConfig.CloseTimeout = 0;
+                licensing.NagScreenConfig.ShowEnterLicenseButton = true;
+                licensing.NagScreenConfig.PurchaseLink = "http://127.0.0.1/buy";
+                List<string> seen = new List<string>();
+                WhenOpen("LicenseForm", 200, form =>
+                {
+                    seen.Add(form.GetType().Name);
+                    form.Close();
+                });
+                WhenOpen("NagScreenForm", 200, form =>
+                {
+                    seen.Add(Find<Label>(form, licensing.NagScreenConfig.PurchaseLinkText).Visible.ToString());
+                    Find<Button>(form, licensing.NagScreenConfig.EnterLicenseButtonText).PerformClick();
+                    Find<Button>(form, licensing.NagScreenConfig.OKButtonText).PerformClick();
+                });
+                Assert.Equal(DialogResult.Ignore, licensing.ShowNagScreen());
+                Assert.Equal(new[] { "True", "LicenseForm" }, seen);
+            }
+        }
+
+        [Fact]
         public void RegistrationFormRunsEachCallAndCloses()
         {
             using (RefusingListener server = new RefusingListener())
