@@ -79,7 +79,6 @@ namespace JalteVex
                 using (RSACryptoServiceProvider rsa = new RSACryptoServiceProvider())
                 {
                     rsa.FromXmlString(publicKey);
-                    SignedXml signedXml = new SignedXml(document);
                     if (signatures.Count != 1)
                     {
                         error = "The license must hold exactly one signature.";
@@ -87,6 +86,7 @@ namespace JalteVex
                     }
                     else
                     {
+                        SignedXml signedXml = new SignedXml(document);
                         signedXml.LoadXml((XmlElement)signatures[0]);
                         if (signedXml.CheckSignature(rsa))
                         {
