@@ -3,34 +3,31 @@ using System.Threading;
 
 internal static class VolatileHelper
 {
-    private static Int32 readSource;
-
     private static Int32 writeSink;
 
     public static void RefreshByte(ref byte value)
     {
-        // Reads readSource with acquire semantics and narrows it to a byte, dropping the upper 24
-        // bits.
-        value = (byte)Volatile.Read(ref VolatileHelper.readSource);
+        value = Volatile.Read(ref value);
         Volatile.Write(ref VolatileHelper.writeSink, (int)value);
     }
 
     public static void RefreshInt(ref int value)
     {
-        value = Volatile.Read(ref VolatileHelper.readSource);
+        value = Volatile.Read(ref value);
         Volatile.Write(ref VolatileHelper.writeSink, value);
     }
 
     public static void RefreshLong(ref long value)
     {
-        value = (Int64)Volatile.Read(ref VolatileHelper.readSource);
+        value = Volatile.Read(ref value);
         // Only the low 32 bits of the long are written to writeSink.
         Volatile.Write(ref VolatileHelper.writeSink, (Int32)value);
     }
 
     public static void RefreshChar(ref char value)
     {
-        value = (char)Volatile.Read(ref VolatileHelper.readSource);
+        // Volatile has no char overload: a full fence before the value is read again.
+        Thread.MemoryBarrier();
         Volatile.Write(ref VolatileHelper.writeSink, (int)value);
     }
 
@@ -40,11 +37,10 @@ internal static class VolatileHelper
     }
 
     /// <summary>
-    /// Uses the length of the first dimension only, so multidimensional arrays are only partly
-    /// cleared.
+    /// Clears every element, in all dimensions of a multidimensional array.
     /// </summary>
     public static void Clear(Array array)
     {
-        Clear(array, 0, array.GetLength(0));
+        Clear(array, 0, array.Length);
     }
 }
