@@ -208,25 +208,24 @@ namespace JalteVex
             {
                 return StringResources.Lookup(-204929252);
             }
-            // The stream is closed only on the success path; if hashing throws, the file handle
-            // stays open until it is finalized.
-            var fileStream = System.IO.File.OpenRead(file_name);
-            // Reset to the start so the whole file is hashed.
-            fileStream.Position = 0L;
-            byte[] InStream;
+            using (var fileStream = System.IO.File.OpenRead(file_name))
             {
-                var withBlock = hashMethod;
-                var argInstance = withBlock;
-                var argName = StringResources.Lookup(-204929244);
-                var argArguments = new object[]
+                // Reset to the start so the whole file is hashed.
+                fileStream.Position = 0L;
+                byte[] InStream;
                 {
-                    fileStream
-                };
-                InStream = (byte[])Conversions.ChangeType(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argInstance, null, argName, argArguments, null, null, null)), typeof(byte[]));
+                    var withBlock = hashMethod;
+                    var argInstance = withBlock;
+                    var argName = StringResources.Lookup(-204929244);
+                    var argArguments = new object[]
+                    {
+                        fileStream
+                    };
+                    InStream = (byte[])Conversions.ChangeType(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argInstance, null, argName, argArguments, null, null, null)), typeof(byte[]));
+                }
+                object temp = RuntimeHelpers.GetObjectValue(BytesToString(InStream));
+                FileHash = Conversions.ToString(temp);
             }
-            object temp = RuntimeHelpers.GetObjectValue(BytesToString(InStream));
-            fileStream.Close();
-            FileHash = Conversions.ToString(temp);
 
             return FileHash;
         }
@@ -263,23 +262,24 @@ namespace JalteVex
                 return null;
             }
 
-            var fileStream = System.IO.File.OpenRead(file_name);
-            fileStream.Position = 0L;
-            byte[] InStream;
+            using (var fileStream = System.IO.File.OpenRead(file_name))
             {
-                var withBlock = hashMethod;
-                var argInstance = withBlock;
-                var argName = StringResources.Lookup(-204929244);
-                var argArguments = new object[]
+                fileStream.Position = 0L;
+                byte[] InStream;
                 {
-                    fileStream
-                };
-                InStream = (byte[])Conversions.ChangeType(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argInstance, null, argName, argArguments, null, null, null)), typeof(byte[]));
-            }
+                    var withBlock = hashMethod;
+                    var argInstance = withBlock;
+                    var argName = StringResources.Lookup(-204929244);
+                    var argArguments = new object[]
+                    {
+                        fileStream
+                    };
+                    InStream = (byte[])Conversions.ChangeType(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argInstance, null, argName, argArguments, null, null, null)), typeof(byte[]));
+                }
 
-            byte[] temp = InStream;
-            fileStream.Close();
-            FileHashBytes = temp;
+                byte[] temp = InStream;
+                FileHashBytes = temp;
+            }
 
             return FileHashBytes;
         }
