@@ -9,7 +9,7 @@ namespace JalteVex
         /// <summary>
         /// Expands the environment variables in a path, such as %APPDATA% or %HOME%.
         /// </summary>
-        public static object aud(string path)
+        public static string ExpandPath(string path)
         {
             return Environment.ExpandEnvironmentVariables(path);
         }

@@ -13,7 +13,7 @@ namespace JalteVex
         /// Posts the request as a form body and returns the reply text. Never throws: a failed call
         /// returns errorPrefix followed by the exception's message.
         /// </summary>
-        public static string it(string url, string request, string errorPrefix)
+        public static string Send(string url, string request, string errorPrefix)
         {
             string result;
             try

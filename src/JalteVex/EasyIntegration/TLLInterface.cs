@@ -166,7 +166,7 @@ namespace JalteVex.EasyIntegration
         public object CurrentLicenseFilePath
         {
             // Reads initChunk directly, so it throws while initialization is still pending.
-            get { return PathResolver.aud(initChunk.LicenseFilePath); }
+            get { return PathResolver.ExpandPath(initChunk.LicenseFilePath); }
         }
 
         //This method can be called only once per class instance
@@ -423,7 +423,7 @@ namespace JalteVex.EasyIntegration
             {
                 request = request + StringResources.Lookup(-204928244) + Email;
             }
-            string response = WebApiClient.it(initChunk.APIURL, request, StringResources.Lookup(-204928226));
+            string response = WebApiClient.Send(initChunk.APIURL, request, StringResources.Lookup(-204928226));
             // The server reply is passed to Register. If it is not a storable valid license, the
             // raw reply is returned, so the caller sees the server's message.
             if (Operators.CompareString(Register(response), StringResources.Lookup(-204928445), false) == 0)
@@ -457,7 +457,7 @@ namespace JalteVex.EasyIntegration
         {
             string result;
             string request = StringResources.Lookup(-204928215) + HWID[false] + StringResources.Lookup(-204928273) + Conversions.ToString(initChunk.ProductID) + StringResources.Lookup(-204928259) + GetMachineName();
-            string response = WebApiClient.it(initChunk.APIURL, request, StringResources.Lookup(-204928226));
+            string response = WebApiClient.Send(initChunk.APIURL, request, StringResources.Lookup(-204928226));
             if (Operators.CompareString(Register(response), StringResources.Lookup(-204928445), false) == 0)
             {
                 result = StringResources.Lookup(-204928445);
@@ -554,7 +554,7 @@ namespace JalteVex.EasyIntegration
             // Name, surname and email are sent even when empty, keeping the field order fixed.
             request = StringResources.Lookup(-204928186) + HWID[false] + StringResources.Lookup(-204928153) + serial + StringResources.Lookup(-204928144) + name + StringResources.Lookup(-204928126) + surname + StringResources.Lookup(-204928111) + email;
             request = request + StringResources.Lookup(-204928259) + GetMachineName();
-            string response = WebApiClient.it(initChunk.APIURL, request, StringResources.Lookup(-204928226));
+            string response = WebApiClient.Send(initChunk.APIURL, request, StringResources.Lookup(-204928226));
             string registrationResult = this.Register(response);
             if (Operators.CompareString(registrationResult, StringResources.Lookup(-204928445), false) == 0)
             {
@@ -583,7 +583,7 @@ namespace JalteVex.EasyIntegration
         {
             string result;
             string request = StringResources.Lookup(-204928094) + HWID[false] + StringResources.Lookup(-204928273) + Conversions.ToString(initChunk.ProductID);
-            string response = WebApiClient.it(initChunk.APIURL, request, StringResources.Lookup(-204928226));
+            string response = WebApiClient.Send(initChunk.APIURL, request, StringResources.Lookup(-204928226));
             // Only an exact success reply removes the local copy. DeleteLicenseInRegistry touches
             // only the registry value, so a license file is left in place.
             if (Operators.CompareString(response, StringResources.Lookup(-204928445), false) == 0)
@@ -606,7 +606,7 @@ namespace JalteVex.EasyIntegration
         {
             bool result;
             string request = StringResources.Lookup(-204928064) + HWID[false] + StringResources.Lookup(-204928273) + Conversions.ToString(initChunk.ProductID);
-            string response = WebApiClient.it(initChunk.APIURL, request, StringResources.Lookup(-204928226));
+            string response = WebApiClient.Send(initChunk.APIURL, request, StringResources.Lookup(-204928226));
             if (response.StartsWith(StringResources.Lookup(-204928226)))
             {
                 result = true;
@@ -660,7 +660,7 @@ namespace JalteVex.EasyIntegration
             request = request + licenseStatus + StringResources.Lookup(-204928882);
             request = request + productVersion + StringResources.Lookup(-204928866);
             request = request + UsageStatus;
-            WebApiClient.it(initChunk.APIURL, request, StringResources.Lookup(-204928226));
+            WebApiClient.Send(initChunk.APIURL, request, StringResources.Lookup(-204928226));
         }
         /// <summary>
         /// Three states: no license loaded, demo license, and full license.
