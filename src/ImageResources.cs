@@ -5,7 +5,7 @@ using System.Drawing;
 /// </summary>
 internal static class ImageResources
 {
-    public static object io()
+    public static Image Logo()
     {
         return new Bitmap(80, 80);
     }

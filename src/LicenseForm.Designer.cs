@@ -89,7 +89,7 @@ internal sealed class LicenseForm : Form
         ((System.ComponentModel.ISupportInitialize)this.logoBox).BeginInit();
         this.advancedGroupBox.SuspendLayout();
         this.SuspendLayout();
-        this.logoBox.Image = (Image)ImageResources.io();
+        this.logoBox.Image = ImageResources.Logo();
         this.logoBox.Location = new Point(10, 10);
         this.logoBox.Size = new Size(80, 80);
         this.logoBox.SizeMode = PictureBoxSizeMode.StretchImage;

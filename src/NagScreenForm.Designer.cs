@@ -86,7 +86,7 @@ internal sealed class NagScreenForm : Form
         this.titleLabel.TabIndex = 3;
         this.titleLabel.Text = StringResources.Lookup(-204925983);
         this.titleLabel.TextAlign = ContentAlignment.MiddleCenter;
-        this.logoBox.Image = (Image)ImageResources.io();
+        this.logoBox.Image = ImageResources.Logo();
         this.logoBox.Location = new Point(10, 10);
         this.logoBox.Margin = new Padding(2);
         this.logoBox.Name = StringResources.Lookup(-204915021);
