@@ -35,7 +35,7 @@ internal sealed class NagScreenForm : Form
 
     public string MoreInfoUrl = String.Empty;
 
-    private object canClose = false;
+    private bool canClose = false;
 
     internal TLLInterface licensing = null;
 
@@ -380,7 +380,7 @@ internal sealed class NagScreenForm : Form
 
     private void NagScreenForm_FormClosing(Object sender, FormClosingEventArgs e)
     {
-        if (Conversions.ToBoolean(Operators.NotObject(canClose)))
+        if (!canClose)
         {
             e.Cancel = true;
         }
