@@ -5,7 +5,6 @@ namespace JalteVex
     using Microsoft.VisualBasic;
     using Microsoft.VisualBasic.CompilerServices;
     using System;
-    using System.Runtime.CompilerServices;
     using System.Security.Cryptography;
     using System.Text;
 
@@ -74,7 +73,6 @@ namespace JalteVex
             // The salt is appended after the text, so text "ab" with salt "c" hashes the same as
             // text "abc" with no salt.
             text += salt;
-            string StringHash;
             object hashMethod;
 
             // The algorithm name is lowercased before it is compared, so matching ignores case. A
@@ -106,23 +104,11 @@ namespace JalteVex
             // Text is encoded as UTF-8 before hashing; changing the encoding changes every hash of
             // non-ASCII text.
             byte[] inBytes = Encoding.UTF8.GetBytes(text);
-            byte[] @byte;
-            {
-                var withBlock = hashMethod;
-                var argInstance = withBlock;
-                var argName = StringResources.Lookup(-204929244);
-                var argArguments = new object[]
-                {
-                    inBytes
-                };
-                // The hashing method is called by name through late binding on the algorithm
-                // object. The algorithm instance is never disposed.
-                @byte = (byte[])Conversions.ChangeType(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argInstance, null, argName, argArguments, null, null, null)), typeof(byte[]));
-            }
+            // The hashing method is called by name through late binding on the algorithm object.
+            // The algorithm instance is never disposed.
+            byte[] hashBytes = (byte[])NewLateBinding.LateGet(hashMethod, null, StringResources.Lookup(-204929244), new object[] { inBytes }, null, null, null);
 
-            StringHash = Conversions.ToString(BytesToString(@byte));
-
-            return StringHash;
+            return BytesToString(hashBytes);
         }
 
         /// <summary>
@@ -136,7 +122,6 @@ namespace JalteVex
             // Salt is appended to the text, exactly as in StringHash.
             text += salt;
 
-            byte[] StringHashBytes;
             object hashMethod;
 
             if (Operators.CompareString(hash_type.ToLower(), StringResources.Lookup(-204929282), false) == 0)
@@ -162,21 +147,7 @@ namespace JalteVex
             }
 
             byte[] inBytes = Encoding.UTF8.GetBytes(text);
-            byte[] @byte;
-            {
-                var withBlock = hashMethod;
-                var argInstance = withBlock;
-                var argName = StringResources.Lookup(-204929244);
-                var argArguments = new object[]
-                {
-                    inBytes
-                };
-                @byte = (byte[])Conversions.ChangeType(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argInstance, null, argName, argArguments, null, null, null)), typeof(byte[]));
-            }
-
-            StringHashBytes = @byte;
-
-            return StringHashBytes;
+            return (byte[])NewLateBinding.LateGet(hashMethod, null, StringResources.Lookup(-204929244), new object[] { inBytes }, null, null, null);
         }
 
         /// <summary>
@@ -186,7 +157,6 @@ namespace JalteVex
         /// <param name="file_name">File to hash</param>
         public static string FileHash(string hash_type, string file_name)
         {
-            string FileHash;
             object hashMethod;
             if (Operators.CompareString(hash_type.ToLower(), StringResources.Lookup(-204929282), false) == 0)
             {
@@ -212,22 +182,9 @@ namespace JalteVex
             {
                 // Reset to the start so the whole file is hashed.
                 fileStream.Position = 0L;
-                byte[] InStream;
-                {
-                    var withBlock = hashMethod;
-                    var argInstance = withBlock;
-                    var argName = StringResources.Lookup(-204929244);
-                    var argArguments = new object[]
-                    {
-                        fileStream
-                    };
-                    InStream = (byte[])Conversions.ChangeType(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argInstance, null, argName, argArguments, null, null, null)), typeof(byte[]));
-                }
-                object temp = RuntimeHelpers.GetObjectValue(BytesToString(InStream));
-                FileHash = Conversions.ToString(temp);
+                byte[] hashBytes = (byte[])NewLateBinding.LateGet(hashMethod, null, StringResources.Lookup(-204929244), new object[] { fileStream }, null, null, null);
+                return BytesToString(hashBytes);
             }
-
-            return FileHash;
         }
 
         /// <summary>
@@ -237,7 +194,6 @@ namespace JalteVex
         /// <param name="file_name">File to hash</param>
         public static byte[] FileHashBytes(string hash_type, string file_name)
         {
-            byte[] FileHashBytes;
             object hashMethod;
             if (Operators.CompareString(hash_type.ToLower(), StringResources.Lookup(-204929282), false) == 0)
             {
@@ -265,42 +221,22 @@ namespace JalteVex
             using (var fileStream = System.IO.File.OpenRead(file_name))
             {
                 fileStream.Position = 0L;
-                byte[] InStream;
-                {
-                    var withBlock = hashMethod;
-                    var argInstance = withBlock;
-                    var argName = StringResources.Lookup(-204929244);
-                    var argArguments = new object[]
-                    {
-                        fileStream
-                    };
-                    InStream = (byte[])Conversions.ChangeType(RuntimeHelpers.GetObjectValue(NewLateBinding.LateGet(argInstance, null, argName, argArguments, null, null, null)), typeof(byte[]));
-                }
-
-                byte[] temp = InStream;
-                FileHashBytes = temp;
+                return (byte[])NewLateBinding.LateGet(hashMethod, null, StringResources.Lookup(-204929244), new object[] { fileStream }, null, null, null);
             }
-
-            return FileHashBytes;
         }
 
         /// <summary>
         /// Convert an array of bytes to a string
         /// </summary>
-        private static object BytesToString(byte[] bytes)
+        private static string BytesToString(byte[] bytes)
         {
             string result = string.Empty;
-            checked
+            // When bytes is empty, the loop never runs, so the result is an empty string.
+            for (int i = 0; i < bytes.Length; i++)
             {
-                // When bytes is empty, lastIndex is -1 and the loop never runs, so the result is
-                // an empty string.
-                int lastIndex = unchecked(bytes.Length) - 1;
-                for (int i = 0; i <= lastIndex; i++)
-                {
-                    // Each byte is formatted with a fixed format from resources; ToLower below
-                    // keeps the output lowercase whatever case that format produces.
-                    result += bytes[i].ToString(StringResources.Lookup(-204929206));
-                }
+                // Each byte is formatted with a fixed format from resources; ToLower below
+                // keeps the output lowercase whatever case that format produces.
+                result += bytes[i].ToString(StringResources.Lookup(-204929206));
             }
             return result.ToLower();
         }
