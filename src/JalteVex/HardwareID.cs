@@ -172,7 +172,7 @@ namespace JalteVex
             text += GetMacAddresses();
             if (EnableMoreDistinctMode)
             {
-                text += Conversions.ToString(GetComponentValue6()) + GetComponentValue7() + GetComponentValue8();
+                text += GetComponentValue6() + GetComponentValue7() + GetComponentValue8();
             }
             if (EnableTerminalServicesMode)
             {
@@ -281,10 +281,7 @@ namespace JalteVex
             return result;
         }
 
-        /// <summary>
-        /// Returns object rather than string, unlike the other component readers.
-        /// </summary>
-        private object GetComponentValue6()
+        private string GetComponentValue6()
         {
             string result = string.Empty;
             try
@@ -361,16 +358,13 @@ namespace JalteVex
                 // Only a single digit is read, so drive indices 0 to 9 are the only ones that
                 // parse correctly.
                 int driveIndex = Convert.ToInt16(entry.Substring(indexPosition, 1));
-                foreach (ManagementObject managementObject2 in new ManagementObjectSearcher(StringResources.Lookup(-204929375) + Conversions.ToString(driveIndex)).Get())
+                foreach (ManagementObject driveObject in new ManagementObjectSearcher(StringResources.Lookup(-204929375) + Conversions.ToString(driveIndex)).Get())
                 {
-                    using (ManagementObjectCollection.ManagementObjectEnumerator enumerator3 = managementObject2.GetRelated(StringResources.Lookup(-204929328)).GetEnumerator())
+                    foreach (ManagementObject relatedObject in driveObject.GetRelated(StringResources.Lookup(-204929328)))
                     {
-                        while (enumerator3.MoveNext())
-                        {
-                            // When several related objects are returned, only the last one's value
-                            // is kept.
-                            result = ((ManagementObject)enumerator3.Current)[StringResources.Lookup(-204929513)].ToString();
-                        }
+                        // When several related objects are returned, only the last one's value is
+                        // kept.
+                        result = relatedObject[StringResources.Lookup(-204929513)].ToString();
                     }
                 }
             }
@@ -399,9 +393,9 @@ namespace JalteVex
                 }
                 int indexPosition = checked(entry.IndexOf(StringResources.Lookup(-204929392)) + 8);
                 int driveIndex = Convert.ToInt16(entry.Substring(indexPosition, 1));
-                foreach (ManagementObject managementObject2 in new ManagementObjectSearcher(StringResources.Lookup(-204929375) + Conversions.ToString(driveIndex)).Get())
+                foreach (ManagementObject driveObject in new ManagementObjectSearcher(StringResources.Lookup(-204929375) + Conversions.ToString(driveIndex)).Get())
                 {
-                    result = managementObject2[StringResources.Lookup(-204929513)].ToString();
+                    result = driveObject[StringResources.Lookup(-204929513)].ToString();
                 }
             }
             catch (Exception projectError)
