@@ -270,7 +270,7 @@ namespace JalteVex.EasyIntegration
         {
             // Returns false when nothing is stored. LastVerificationResult always ends up holding
             // either the success text or the failure reason.
-            bool result = default(bool);
+            bool result;
             byte[] licenseBytes = null;
             // An empty LicenseFilePath means the license lives in the registry. Register uses the
             // same rule when it writes, so reads and writes always agree on where the license is.
@@ -406,8 +406,7 @@ namespace JalteVex.EasyIntegration
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                Exception em = ex;
-                result = em.Message;
+                result = ex.Message;
                 ProjectData.ClearProjectError();
             }
             return result;
@@ -641,7 +640,7 @@ namespace JalteVex.EasyIntegration
 
         private void SendUsageInfoWorker()
         {
-            string UsageStatus = usageStatus;
+            string currentStatus = usageStatus;
             string licenseStatus = GetLicenseStatus();
             // This fallback stays in place if the entry assembly or its version cannot be read,
             // for example GetEntryAssembly returning null in an unmanaged host.
@@ -659,7 +658,7 @@ namespace JalteVex.EasyIntegration
             string request = StringResources.Lookup(-204928930) + HWID[false] + StringResources.Lookup(-204928273) + Conversions.ToString(initChunk.ProductID) + StringResources.Lookup(-204928898);
             request = request + licenseStatus + StringResources.Lookup(-204928882);
             request = request + productVersion + StringResources.Lookup(-204928866);
-            request = request + UsageStatus;
+            request = request + currentStatus;
             WebApiClient.Send(initChunk.APIURL, request, StringResources.Lookup(-204928226));
         }
         /// <summary>
